@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 Partial Public Class Categorize
 
     ''' <summary>
-    ''' The D suffix keeps full Decimal precision; Friend limits access to this assembly.
+    ''' The greatest density assumed, in ounces per cubic inch, when a piece has no weight.
     ''' </summary>
     Friend Const cnMax_Density As Decimal = 13.121433900820895732978900524D
 

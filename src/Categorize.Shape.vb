@@ -39,7 +39,7 @@ Partial Public Class Categorize
                 ' Any missing side makes the product Nothing, so the Else branch runs and the
                 ' result is unknown. Example: 4*4*4*13.12 is about 840, which is within 1120, so
                 ' this returns True.
-                If nHeight * nLength * nThickness * 13.121433900820895732978900524D <= 1120 Then
+                If nHeight * nLength * nThickness * cnMax_Density <= 1120 Then
                     Return True 'assume small enough
                 Else
                     Return Nothing 'unknown
