@@ -74,7 +74,7 @@ Partial Public Class Categorize
         If cForceCatg.Length > 1 Then
             If cForceCatg.Contains("FLAT") Then
                 cForceCatg = "F"
-            ElseIf cForceCatg.Contains("LETTER") AndAlso lSortAuto <> False AndAlso lAutoFlat <> False Then
+            ElseIf cForceCatg.Contains("LETTER") AndAlso lSortAuto AndAlso lAutoFlat Then
                 ' FLAT is tested first. A forced letter with both automation flags set becomes F,
                 ' e.g. "LETTER" with lSortAuto and lAutoFlat True is tried as a flat.
                 cForceCatg = "F"

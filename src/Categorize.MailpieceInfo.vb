@@ -73,7 +73,7 @@ Partial Public Class Categorize
 
         Dim sRet As String = ""
 
-        sRet &= "" & vbTab & "<piece_info>" & vbCrLf
+        sRet &= vbTab & "<piece_info>" & vbCrLf
         sRet &= vbTab & vbTab & "<type>" & escapeXMLchars(strType) & "</type>" & vbCrLf
         sRet &= vbTab & vbTab & "<qualifies>" & escapeXMLchars(strQualifies) & "</qualifies>" & vbCrLf
         sRet &= vbTab & "</piece_info>" & vbCrLf
