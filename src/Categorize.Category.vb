@@ -123,13 +123,12 @@ Partial Public Class Categorize
 
             'First determine if the piece is mailable, then qualify
             Dim lIsMailable As Boolean? = isMailable(nHeight, nLength, nThickness, nWeight, nIrregular, cMailClass, cMailRate)
-            ' Inverts the result so True now means not mailable. Nothing stays Nothing, so an
-            ' undetermined answer from isMailable stays distinct from either outcome.
+            ' Inverts the result so True now means not mailable. The If operator here is typed
+            ' Boolean, so an undetermined answer from isMailable becomes False.
             lIsMailable = If(lIsMailable Is Nothing, Nothing, Not lIsMailable.Value)
 
-            ' If lIsMailable is Nothing, this comparison gives Nothing and the If treats it as
-            ' False. Only a definite False from isMailable yields NONMAILABLE, and unknown
-            ' mailability goes on to categorisation.
+            ' Only a definite False from isMailable yields NONMAILABLE, and unknown mailability
+            ' goes on to categorisation.
             If lIsMailable = True Then
                 cCatg = "NONMAILABLE"
             Else

@@ -140,9 +140,9 @@ Partial Public Class Categorize
             Return ("FLAT")
         End If
 
-        ' The parcel checks always pass class "PSVC" and rate "PARCPOST"-style values
-        ' "PSVC"/"PARPOST" rather than the caller's, so the parcel size group depends only on
-        ' dimensions, weight and nIrregular, not on the requested class or rate.
+        ' The parcel checks always pass class "PSVC" and rate "PARPOST" rather than the
+        ' caller's, so the parcel size group depends only on dimensions, weight and nIrregular,
+        ' not on the requested class or rate.
         If String.IsNullOrEmpty(qualifies("MACHINABLE PARCEL", nHeight, nLength, nThickness, nWeight, "PSVC", "PARPOST", nIrregular, Nothing, False)) Then
             Return ("MACHINABLE PARCEL")
         End If
